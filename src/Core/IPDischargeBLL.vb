@@ -3,7 +3,7 @@ Namespace Cylaza.Mediware.CAS.Core
     Public Class IPDischargeBLL
         ''' <summary>The discharge status of the admission; empty while it is not discharged.</summary>
         Public Function CheckDischarge(ipNo As String) As String
-            Return CStr(DataAccess.Scalar("SELECT Status FROM IPDischarge WHERE IPNo = @p0", ipNo))
+            Return If(CStr(DataAccess.Scalar("SELECT Status FROM IPDischarge WHERE IPNo = @p0", ipNo)), "")
         End Function
     End Class
 End Namespace
