@@ -242,4 +242,14 @@ Public Class PageTests
         Assert.Equal("MILK", site.Db.Value("SELECT upper(OtherAllergy) FROM Allergies WHERE PatientNo = @p0", patient))
         Assert.Contains("Invalid Visit Date Exception Path : /EMR/Allergies.aspx?PT_No=" & patient, File.ReadAllText(Path.Combine(Path.GetDirectoryName(site.Db.Path), "ErrorLog.txt")))
     End Sub
+
+    <Fact>
+    Public Sub LookUp_OffersMatchingGenericsThenTheBrandsOfTheChosenOne()
+        Dim browser As Browser = site.SignIn()
+        Assert.Equal("[{""code"":""G001"",""name"":""Paracetamol""}]", browser.Get("/EMR/DrugLookup.ashx?term=cetam"))
+        Assert.Equal("[{""code"":""B002"",""name"":""Calpol 650""},{""code"":""B001"",""name"":""Crocin 500""}]", browser.Get("/EMR/DrugLookup.ashx?term=&generic=G001"))
+        Assert.Equal("[{""code"":""B001"",""name"":""Crocin 500""}]", browser.Get("/EMR/DrugLookup.ashx?term=cro&generic=G001"))
+        Assert.Equal("[]", browser.Get("/EMR/DrugLookup.ashx?term=cro&generic=G002"))
+        Assert.Equal("[]", browser.Get("/EMR/DrugLookup.ashx?term=zzz"))
+    End Sub
 End Class
