@@ -7,7 +7,6 @@ cd "$(dirname "$0")"
 PORT="${PORT:-8080}"
 FASTCGI_PORT="${FASTCGI_PORT:-$((PORT + 1000))}"
 ROOT="$PWD/src"
-export MONO_IOMAP=all
 
 dotnet build src/App.vbproj -nologo -v q
 [ -f src/App_Data/emr.db ] || sqlite3 src/App_Data/emr.db < src/App_Data/schema.sql
