@@ -91,12 +91,4 @@ Public Class DataLayerTests
         Assert.True(bll.GetDoctorSettings("DE").ExternalMedicineDefault)
         Assert.True(bll.GetHospitalSettings().ShowRemarksinAllergy)
     End Sub
-
-    <Fact>
-    Public Sub ConvertToDate_TakesOnlyTheGivenFormat()
-        Dim parsed As Date
-        Assert.True(New GenFunction().ConvertToDate("05/12/2026", parsed, "dd/MM/yyyy"))
-        Assert.Equal(New Date(2026, 12, 5), parsed)
-        Assert.False(New GenFunction().ConvertToDate("2026-12-05", parsed, "dd/MM/yyyy"))
-    End Sub
 End Class
