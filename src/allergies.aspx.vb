@@ -386,7 +386,7 @@ Partial Public Class EMR_Allergies
             Return
         Else
             If blDobuttonCommand = True Then
-                If ViewState("Added") = "Y" Or ViewState("Add") = "Y" Then Save() : ViewState("Added") = "" : ViewState("Adds") = ""
+                If ViewState("Added") = "Y" Or ViewState("Add") = "Y" Then Save() : ViewState("Added") = "" : ViewState("Add") = ""
             Else
                 Save()
             End If

@@ -200,6 +200,18 @@ Public Class PageTests
     End Sub
 
     <Fact>
+    Public Sub Save_DoesNotSaveWhenTheTypedEntryIsADuplicateEvenAfterAnEarlierAutoAdd()
+        Dim page As AllergyPage = site.SignIn().Open(NewPatient())
+        page.Add("rptAllergy", Generic("Paracetamol", "G001"))
+        page.Save(Typed("txtOtherAllergy", "Milk"))
+        Assert.Contains("ShowError('Info','Data Saved')", page.Html)
+
+        page.Save(Typed("txtGeneric", "Paracetamol", "hidFooterGenericCode", "G001"))
+        Assert.Contains("ShowError('Warning','Item already added')", page.Html)
+        Assert.DoesNotContain("Data Saved", page.Html)
+    End Sub
+
+    <Fact>
     Public Sub Save_AsksForDataWhenNothingIsListedAndNothingRemoved()
         Dim patient As String = NewPatient()
         Dim page As AllergyPage = site.SignIn().Open(patient).Save()
