@@ -35,7 +35,7 @@
                     $('#btSave').hide();
                 }
                 if ('<%=HttpUtility.JavaScriptStringEncode(Request("FrmPage"))%>' == "IP" || '<%=HttpUtility.JavaScriptStringEncode(Request("LAB"))%>' == "False" || '<%=HttpUtility.JavaScriptStringEncode(Request("CallFrom"))%>' != "CE") {
-                    $('#rptOtherAllergy_txtGeneric').focus();
+                    $('#rptAllergy_txtGeneric').focus();
                 }
             });
 

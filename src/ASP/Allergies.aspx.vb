@@ -863,7 +863,7 @@ Namespace ASP
             writer.Write(HttpUtility.JavaScriptStringEncode(Request("LAB")))
             Me.WriteUTF8ResourceString(writer, 7619, 748, True)
             writer.Write(HttpUtility.JavaScriptStringEncode(Request("CallFrom")))
-            writer.Write("' != ""CE"") {" & vbCrLf & "                    $('#rptOtherAllergy_txtGeneric').focus();" & vbCrLf & "                }" & vbCrLf & "            });" & vbCrLf & vbCrLf & "            if ('")
+            writer.Write("' != ""CE"") {" & vbCrLf & "                    $('#rptAllergy_txtGeneric').focus();" & vbCrLf & "                }" & vbCrLf & "            });" & vbCrLf & vbCrLf & "            if ('")
             writer.Write(HttpUtility.JavaScriptStringEncode(Request("CallFrom")))
             Me.WriteUTF8ResourceString(writer, 8367, 9072, True)
             writer.Write(HttpUtility.JavaScriptStringEncode(Request("DoCode")))
