@@ -324,7 +324,7 @@ Partial Public Class EMR_Allergies
                 If strExGcd.Value = "Y" Then
                     If strItemCd.Value <> ExGenCode Or straddExGenCode.Value <> ExMedCode Then
                         dt.Rows.Add(sl, lblGName.Text, lblBName.Text, strGCd.Value, imgRemove.CommandArgument, strExGcd.Value, strItemCd.Value, straddExGenCode.Value, lblRemarks.Text)
-                        sl = 1
+                        sl += 1
                     End If
                 Else
                     If imgRemove.CommandArgument <> "" AndAlso imgRemove.CommandArgument <> id Then
@@ -332,13 +332,13 @@ Partial Public Class EMR_Allergies
                             'Allready Skip
                         Else
                             dt.Rows.Add(sl, lblGName.Text, lblBName.Text, strGCd.Value, imgRemove.CommandArgument, strExGcd.Value, strItemCd.Value, straddExGenCode.Value, lblRemarks.Text)
-                            sl = 1
+                            sl += 1
                         End If
 
                     Else
                         If strGCd.Value <> genericCode Then
                             dt.Rows.Add(sl, lblGName.Text, lblBName.Text, strGCd.Value, imgRemove.CommandArgument, strExGcd.Value, strItemCd.Value, straddExGenCode.Value, lblRemarks.Text)
-                            sl = 1
+                            sl += 1
                         End If
                     End If
                 End If
