@@ -116,7 +116,7 @@ Partial Public Class EMR_Allergies
         Dim strExMed, strExGencode, strExMedCode As String
         Dim strGCd As New HtmlInputHidden
         Dim strItemCd As New HtmlInputHidden
-        Dim strFitemCd As String
+        Dim strGenericCd As String
         Dim lblRemarks As New Label
         Dim medname, genname As String
         Dim Genobj As GenFunction
@@ -128,11 +128,11 @@ Partial Public Class EMR_Allergies
         Try
             ViewState("Added") = ""
             If e.CommandName = "Remove" Then
-                strFitemCd = CType(e.Item.FindControl("hidGenericCode"), HtmlInputHidden).Value
+                strGenericCd = CType(e.Item.FindControl("hidGenericCode"), HtmlInputHidden).Value
                 strExGencode = CType(e.Item.FindControl("hidExGenCode"), HtmlInputHidden).Value
                 strExMedCode = CType(e.Item.FindControl("hidExmedCode"), HtmlInputHidden).Value
                 lblRemarks.Text = CType(e.Item.FindControl("lblRemarks"), Label).Text
-                rptAllergy.DataSource = FillDt(e.CommandArgument, strFitemCd, strExGencode, strExMedCode)
+                rptAllergy.DataSource = FillDt(e.CommandArgument, strGenericCd, strExGencode, strExMedCode)
                 rptAllergy.DataBind()
                 CType(rptAllergy.Controls(rptAllergy.Controls.Count - 1).Controls(0).FindControl("txtGeneric"), HtmlInputText).Focus()
                 RunScript("$('#rptAllergy_txtGeneric').click();")
@@ -140,7 +140,7 @@ Partial Public Class EMR_Allergies
                 ViewState("Removed") = "Y"
             ElseIf e.CommandName = "Add" Then
                 strItemCode = CType(rptAllergy.Controls(rptAllergy.Controls.Count - 1).Controls(0).FindControl("hidFootItemCode"), HtmlInputHidden).Value
-                strFitemCd = CType(rptAllergy.Controls(rptAllergy.Controls.Count - 1).Controls(0).FindControl("hidFooterGenericCode"), HtmlInputHidden).Value
+                strGenericCd = CType(rptAllergy.Controls(rptAllergy.Controls.Count - 1).Controls(0).FindControl("hidFooterGenericCode"), HtmlInputHidden).Value
 
                 strItemCd.Value = CType(rptAllergy.Controls(rptAllergy.Controls.Count - 1).Controls(0).FindControl("hidFootItemCode"), HtmlInputHidden).Value
                 strGCd.Value = CType(rptAllergy.Controls(rptAllergy.Controls.Count - 1).Controls(0).FindControl("hidFooterGenericCode"), HtmlInputHidden).Value
@@ -152,12 +152,12 @@ Partial Public Class EMR_Allergies
                     Return
                 End If
 
-                DT1 = FillDt(strItemCode, strFitemCd, strGCd.Value, strItemCd.Value, lblRemarks.Text)
+                DT1 = FillDt(strItemCode, strGenericCd, strGCd.Value, strItemCd.Value, lblRemarks.Text)
                 If DT1.Rows.Count = rptAllergy.Items.Count Then
 
                     genname = CType(rptAllergy.Controls(rptAllergy.Controls.Count - 1).Controls(0).FindControl("txtGeneric"), HtmlInputText).Value.Trim
                     medname = CType(rptAllergy.Controls(rptAllergy.Controls.Count - 1).Controls(0).FindControl("txtBrand"), HtmlInputText).Value.Trim
-                    strFitemCd = CType(rptAllergy.Controls(rptAllergy.Controls.Count - 1).Controls(0).FindControl("hidFooterGenericCode"), HtmlInputHidden).Value
+                    strGenericCd = CType(rptAllergy.Controls(rptAllergy.Controls.Count - 1).Controls(0).FindControl("hidFooterGenericCode"), HtmlInputHidden).Value
                     lblRemarks.Text = CType(rptAllergy.Controls(rptAllergy.Controls.Count - 1).Controls(0).FindControl("txtFooterRemarks"), HtmlInputText).Value
 
                     If CType(rptAllergy.Controls(rptAllergy.Controls.Count - 1).Controls(0).FindControl("chkExtMed"), HtmlInputCheckBox).Checked Then
@@ -172,9 +172,9 @@ Partial Public Class EMR_Allergies
                         strItemCd.Value = "" : strGCd.Value = ""
                     End If
 
-                    DT1.Rows.Add(rptAllergy.Items.Count, genname, medname, strFitemCd, strItemCode, strExMed, strGCd.Value, strItemCd.Value, lblRemarks.Text)
+                    DT1.Rows.Add(rptAllergy.Items.Count, genname, medname, strGenericCd, strItemCode, strExMed, strGCd.Value, strItemCd.Value, lblRemarks.Text)
 
-                    If strItemCode.Length > 0 Or strFitemCd.Length > 0 Then
+                    If strItemCode.Length > 0 Or strGenericCd.Length > 0 Then
                         rptAllergy.DataSource = DT1
                         rptAllergy.DataBind()
                     End If
@@ -293,9 +293,9 @@ Partial Public Class EMR_Allergies
 
         Dim imgRemove As ImageButton
         Dim strGCd As HtmlInputHidden
-        Dim strExGcd As HtmlInputHidden
-        Dim strItemCd As HtmlInputHidden
-        Dim straddExGenCode As HtmlInputHidden
+        Dim strExtMed As HtmlInputHidden
+        Dim strExGenCd As HtmlInputHidden
+        Dim strExMedCd As HtmlInputHidden
         Dim sl As Integer = 1
         Dim genUtil As GenFunction
         Dim i As Integer
@@ -316,14 +316,14 @@ Partial Public Class EMR_Allergies
                 lblBName = CType(rptAllergy.Items(i).FindControl("lblBName"), Label)
                 imgRemove = CType(rptAllergy.Items(i).FindControl("imgRemove"), ImageButton)
                 strGCd = CType(rptAllergy.Items(i).FindControl("hidGenericCode"), HtmlInputHidden)
-                strExGcd = CType(rptAllergy.Items(i).FindControl("hidExternalMedicine"), HtmlInputHidden)
-                strItemCd = CType(rptAllergy.Items(i).FindControl("hidExGenCode"), HtmlInputHidden)
-                straddExGenCode = CType(rptAllergy.Items(i).FindControl("hidExmedCode"), HtmlInputHidden)
+                strExtMed = CType(rptAllergy.Items(i).FindControl("hidExternalMedicine"), HtmlInputHidden)
+                strExGenCd = CType(rptAllergy.Items(i).FindControl("hidExGenCode"), HtmlInputHidden)
+                strExMedCd = CType(rptAllergy.Items(i).FindControl("hidExmedCode"), HtmlInputHidden)
                 lblRemarks = CType(rptAllergy.Items(i).FindControl("lblRemarks"), Label)
 
-                If strExGcd.Value = "Y" Then
-                    If strItemCd.Value <> ExGenCode Or straddExGenCode.Value <> ExMedCode Then
-                        dt.Rows.Add(sl, lblGName.Text, lblBName.Text, strGCd.Value, imgRemove.CommandArgument, strExGcd.Value, strItemCd.Value, straddExGenCode.Value, lblRemarks.Text)
+                If strExtMed.Value = "Y" Then
+                    If strExGenCd.Value <> ExGenCode Or strExMedCd.Value <> ExMedCode Then
+                        dt.Rows.Add(sl, lblGName.Text, lblBName.Text, strGCd.Value, imgRemove.CommandArgument, strExtMed.Value, strExGenCd.Value, strExMedCd.Value, lblRemarks.Text)
                         sl += 1
                     End If
                 Else
@@ -331,13 +331,13 @@ Partial Public Class EMR_Allergies
                         If imgRemove.CommandArgument.Trim = "." AndAlso strGCd.Value = genericCode Then
                             'Allready Skip
                         Else
-                            dt.Rows.Add(sl, lblGName.Text, lblBName.Text, strGCd.Value, imgRemove.CommandArgument, strExGcd.Value, strItemCd.Value, straddExGenCode.Value, lblRemarks.Text)
+                            dt.Rows.Add(sl, lblGName.Text, lblBName.Text, strGCd.Value, imgRemove.CommandArgument, strExtMed.Value, strExGenCd.Value, strExMedCd.Value, lblRemarks.Text)
                             sl += 1
                         End If
 
                     Else
                         If strGCd.Value <> genericCode Then
-                            dt.Rows.Add(sl, lblGName.Text, lblBName.Text, strGCd.Value, imgRemove.CommandArgument, strExGcd.Value, strItemCd.Value, straddExGenCode.Value, lblRemarks.Text)
+                            dt.Rows.Add(sl, lblGName.Text, lblBName.Text, strGCd.Value, imgRemove.CommandArgument, strExtMed.Value, strExGenCd.Value, strExMedCd.Value, lblRemarks.Text)
                             sl += 1
                         End If
                     End If
@@ -427,7 +427,7 @@ Partial Public Class EMR_Allergies
                 Dim lblBName As Label
                 Dim imgRemove As ImageButton
                 Dim strGCd As HtmlInputHidden
-                Dim strExGcd As HtmlInputHidden
+                Dim strExtMed As HtmlInputHidden
                 Dim i As Integer
                 For i = 0 To rptAllergy.Items.Count - 1
                     Dim dto As New AllergiesDto
@@ -435,13 +435,13 @@ Partial Public Class EMR_Allergies
                     lblBName = CType(rptAllergy.Items(i).FindControl("lblBName"), Label)
                     imgRemove = CType(rptAllergy.Items(i).FindControl("imgRemove"), ImageButton)
                     strGCd = CType(rptAllergy.Items(i).FindControl("hidGenericCode"), HtmlInputHidden)
-                    strExGcd = CType(rptAllergy.Items(i).FindControl("hidExternalMedicine"), HtmlInputHidden)
+                    strExtMed = CType(rptAllergy.Items(i).FindControl("hidExternalMedicine"), HtmlInputHidden)
                     lblRemarks = CType(rptAllergy.Items(i).FindControl("lblRemarks"), Label)
 
 
                     dto.EditDate = CDate(Date.Today)
                     dto.GenericName = lblGName.Text
-                    If strExGcd.Value = "Y" Then
+                    If strExtMed.Value = "Y" Then
                         dto.ExtMedicineCode = CType(rptAllergy.Items(i).FindControl("hidExmedCode"), HtmlInputHidden).Value
                         dto.ExtMedGenericCode = CType(rptAllergy.Items(i).FindControl("hidExGenCode"), HtmlInputHidden).Value
                         dto.ItemCode = ""
