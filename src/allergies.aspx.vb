@@ -414,7 +414,7 @@ Partial Public Class EMR_Allergies
 
             If chkNKA.Checked Then
                 Dim dto As New AllergiesDto
-                dto.EditDate = CDate(Date.Today)
+                dto.EditDate = Date.Today
                 dto.AllergyType = ""
                 dto.OtherAllergy = "NKA"
                 dto.UserCode = Session("UserCode")
@@ -439,7 +439,7 @@ Partial Public Class EMR_Allergies
                     lblRemarks = CType(rptAllergy.Items(i).FindControl("lblRemarks"), Label)
 
 
-                    dto.EditDate = CDate(Date.Today)
+                    dto.EditDate = Date.Today
                     dto.GenericName = lblGName.Text
                     If strExtMed.Value = "Y" Then
                         dto.ExtMedicineCode = CType(rptAllergy.Items(i).FindControl("hidExmedCode"), HtmlInputHidden).Value
@@ -469,7 +469,7 @@ Partial Public Class EMR_Allergies
                 lblOtherAllergies = CType(rptOtherAllergy.Items(j).FindControl("lblOtherAllergy"), Label)
                 hdnOtheraa = CType(rptOtherAllergy.Items(j).FindControl("hidALLERGYTYPECode"), HtmlInputHidden)
                 lblOtherRemarks = CType(rptOtherAllergy.Items(j).FindControl("lblOtherRemarks"), Label)
-                dto.EditDate = CDate(Date.Today)
+                dto.EditDate = Date.Today
                 dto.AllergyType = hdnOtheraa.Value
                 dto.OtherAllergy = lblOtherAllergies.Text.Trim.Replace("'", "''")
                 dto.PatientNo = Request.QueryString("PT_NO")
